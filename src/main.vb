@@ -246,6 +246,22 @@ Partial Friend Class Main
 
     End Sub
 
+    ''' <summary>
+    ''' The user's aircraft, as asked for by StartClouds, the update timer and PositionChanged
+    ''' (LoadNewWeatherStations) or by the "Nearest weather" button (Plane).
+    ''' </summary>
+    Private Sub fsx_simconnect_OnRecvSimobjectDataBytype(ByVal sender As SimConnect, _
+      ByVal data As SIMCONNECT_RECV_SIMOBJECT_DATA_BYTYPE)
+        Dim PlaneData As Main.Plane = CType(data.dwData(0), Main.Plane)
+        Select Case data.dwRequestID
+            Case DataRequests.LoadNewWeatherStations
+                CheckWeatherStationsCurrent(PlaneData.latitude, PlaneData.longitude)
+            Case DataRequests.Plane
+                fsx_simconnect.WeatherRequestObservationAtNearestStation(DataRequests.NearestWeather, _
+                  PlaneData.latitude, PlaneData.longitude)
+        End Select
+    End Sub
+
     Private Sub fsx_simconnect_OnRecvException(ByVal sender As SimConnect, _
       ByVal data As SIMCONNECT_RECV_EXCEPTION)
         Dim eException As SIMCONNECT_EXCEPTION = CType(data.dwException, SIMCONNECT_EXCEPTION)
