@@ -54,7 +54,8 @@ Module FPdata
         End Try
         Stream = req.GetResponseStream
         S = New IO.StreamReader(Stream)
-        Return S.ReadToEnd
+        GetWebPage = S.ReadToEnd
+        S.Close()
     End Function
 
     ''' <summary>
@@ -85,7 +86,8 @@ Module FPdata
         End Try
         Stream = req.GetResponseStream
         S = New IO.StreamReader(Stream)
-        Return S.ReadToEnd
+        GetWebPageSecure = S.ReadToEnd
+        S.Close()
 
     End Function
 

@@ -546,6 +546,7 @@ Partial Friend Class Main
 
             End If
         End While
+        srReader.Close()
         ' The fetched set only replaces the current one when it holds more than 3000 stations. A
         ' short or broken download, say 2500 lines, leaves the previous reports in use, and the
         ' sim shows a magenta warning for 60 seconds.
