@@ -25,7 +25,10 @@ Public Class SimConnect
     ''' <summary>
     ''' Under Mono a message is posted to a window's own queue through WinForms' internal XplatUI.
     ''' </summary>
-    Private Shared ReadOnly XplatUI As Type = GetType(System.Windows.Forms.Control).Assembly.GetType("System.Windows.Forms.XplatUI")
+    Private Shared ReadOnly Msg As Type = GetType(System.Windows.Forms.Control).Assembly.GetType("System.Windows.Forms.Msg")
+    Private Shared ReadOnly PostMessage As MethodInfo = GetType(System.Windows.Forms.Control).Assembly _
+        .GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.Static Or BindingFlags.NonPublic, _
+                                                           Nothing, New Type() {GetType(IntPtr), Msg, GetType(IntPtr), GetType(IntPtr)}, Nothing)
 
     Private ReadOnly _Window As IntPtr, _UserMessage As UInteger
     Private ReadOnly _Waiting As New Queue(Of SIMCONNECT_RECV)
@@ -57,10 +60,7 @@ Public Class SimConnect
         SyncLock _Waiting
             _Waiting.Enqueue(Message)
         End SyncLock
-        Dim Msg As Type = XplatUI.Assembly.GetType("System.Windows.Forms.Msg")
-        XplatUI.GetMethod("PostMessage", BindingFlags.Static Or BindingFlags.NonPublic, Nothing, _
-                          New Type() {GetType(IntPtr), Msg, GetType(IntPtr), GetType(IntPtr)}, Nothing) _
-            .Invoke(Nothing, New Object() {_Window, [Enum].ToObject(Msg, _UserMessage), IntPtr.Zero, IntPtr.Zero})
+        PostMessage.Invoke(Nothing, New Object() {_Window, [Enum].ToObject(Msg, _UserMessage), IntPtr.Zero, IntPtr.Zero})
     End Sub
 
     ''' <summary>
