@@ -6,6 +6,7 @@ Imports System.Reflection
 Imports System.Threading
 
 Public Class SimConnect
+    Implements IDisposable
     Public Const SIMCONNECT_GROUP_PRIORITY_HIGHEST As UInteger = 1
 
     Public Delegate Sub RecvOpenEventHandler(ByVal sender As SimConnect, ByVal data As SIMCONNECT_RECV_OPEN)
@@ -52,6 +53,13 @@ Public Class SimConnect
         Post(New SIMCONNECT_RECV_OPEN)
     End Sub
 
+    ''' <summary>
+    ''' Closes the connection: the simulator sends it nothing more.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Simulator.Disconnect(Me)
+    End Sub
+
     Private Shared Function Key(ByVal id As [Enum]) As UInteger
         Return Convert.ToUInt32(id)
     End Function
@@ -73,7 +81,9 @@ Public Class SimConnect
                 If _Waiting.Count = 0 Then Exit Sub
                 Message = _Waiting.Dequeue()
             End SyncLock
-            If TypeOf Message Is SIMCONNECT_RECV_OPEN Then
+            If Message Is Nothing Then
+                Throw New System.Runtime.InteropServices.COMException("The simulator closed the connection")
+            ElseIf TypeOf Message Is SIMCONNECT_RECV_OPEN Then
                 RaiseEvent OnRecvOpen(Me, DirectCast(Message, SIMCONNECT_RECV_OPEN))
             ElseIf TypeOf Message Is SIMCONNECT_RECV_EXCEPTION Then
                 RaiseEvent OnRecvException(Me, DirectCast(Message, SIMCONNECT_RECV_EXCEPTION))
@@ -156,6 +166,10 @@ Public Class SimConnect
 
     Public Sub WeatherSetModeCustom()
         Console.WriteLine("Weather mode: custom")
+    End Sub
+
+    Public Sub WeatherSetModeServer(ByVal dwPort As UInteger, ByVal dwSeconds As UInteger)
+        Console.WriteLine("Weather mode: real world, updated every " & dwSeconds & " s")
     End Sub
 
     ''' <summary>

@@ -23,6 +23,12 @@ Public NotInheritable Class Simulator
         End SyncLock
     End Sub
 
+    Friend Shared Sub Disconnect(ByVal Connection As SimConnect)
+        SyncLock Connections
+            Connections.Remove(Connection)
+        End SyncLock
+    End Sub
+
     Private Shared Sub ReadCommands()
         Dim Line As String = Console.In.ReadLine()
         While Line IsNot Nothing
@@ -49,7 +55,7 @@ Public NotInheritable Class Simulator
     End Sub
 
     ''' <summary>
-    ''' move LAT LON ALT (degrees, degrees, feet) | menu TEXT | quit | exception NUMBER
+    ''' move LAT LON ALT (degrees, degrees, feet) | menu TEXT | quit | crash | exception NUMBER
     ''' </summary>
     Public Shared Sub Execute(ByVal Command As String)
         Dim Words() As String = Command.Trim().Split(New Char() {" "c}, 2)
@@ -77,12 +83,18 @@ Public NotInheritable Class Simulator
                         Connection.Post(New SIMCONNECT_RECV)
                     Next
                     Connections.Clear()
+                Case "crash"
+                    ' Gone without a quit message: the next ReceiveMessage throws.
+                    For Each Connection In Connections
+                        Connection.Post(Nothing)
+                    Next
+                    Connections.Clear()
                 Case "exception"
                     For Each Connection In Connections
                         Connection.Post(New SIMCONNECT_RECV_EXCEPTION With {.dwException = UInteger.Parse(Rest)})
                     Next
                 Case Else
-                    Console.WriteLine("Commands: move LAT LON ALT | menu TEXT | quit | exception NUMBER")
+                    Console.WriteLine("Commands: move LAT LON ALT | menu TEXT | quit | crash | exception NUMBER")
             End Select
         End SyncLock
     End Sub
