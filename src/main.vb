@@ -758,6 +758,9 @@ Partial Friend Class Main
             timerBackgroudMetar.Enabled = False
             timerWeatherUpdate.Enabled = False
             fsx_simconnect.Text(SIMCONNECT_TEXT_TYPE.PRINT_MAGENTA, 2, FSXEvents.TextMessage, "Open Clouds Stopped")
+            ' The simulator takes its real world weather again, updated every 15 minutes.
+            _WeatherMode = WeatherModes.FSXRealWorld15Min
+            fsx_simconnect.WeatherSetModeServer(0, 900)
         Catch ex As Exception
             MsgBox("Not connected to fsx")
         End Try

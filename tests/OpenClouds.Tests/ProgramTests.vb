@@ -95,10 +95,18 @@ Public Class ProgramTests
             Assert.Equal("Not connected to fsx", MessageBoxes(DialogResult.OK, Sub() M.btnFSXWeather.PerformClick()).Single().Split(":"c)(1).Trim())
         End Using
         WithOnlineMain(Sub(M)
+                           M._WeatherMode = Main.WeatherModes.CalsaVia
                            M.timerWeatherUpdate.Enabled = True
                            Dim Output = Printed(Sub() M.btnFSXWeather.PerformClick())
                            Assert.Contains("Text PRINT_MAGENTA for 2 s: Open Clouds Stopped", Output)
+                           Assert.Contains("Weather mode: real world, updated every 900 s", Output)
                            Assert.False(M.timerWeatherUpdate.Enabled)
+
+                           ' Moving the aircraft afterwards loads no stations and sends nothing.
+                           Simulator.Execute("move 51.15 -0.19 500")
+                           Simulator.Execute("exception 1")
+                           PumpUntil(Function() M.txtMessages.Text.StartsWith("Exception"))
+                           Assert.False(M.timerBackgroudMetar.Enabled)
                        End Sub)
     End Sub
 
