@@ -109,6 +109,10 @@ Partial Friend Class Main
                 Case Else
                     MyBase.DefWndProc(m)
             End Select
+        Catch ex As COMException
+            ' The simulator closed without its quit message: go off line, so the background timer
+            ' reconnects.
+            fsx_simconnect_OnRecvQuit(fsx_simconnect, Nothing)
         Catch ex As Exception
 
         End Try

@@ -124,6 +124,13 @@ Public Class ProgramTests
                            CallPrivate(M, "TimerBackgrond_Tick", M, EventArgs.Empty)
                            PumpUntil(Function() IsOnline(M))
                            Assert.StartsWith("Connected to FSX" & vbCrLf & "Disconnected from FSX", M.txtMessages.Text)
+
+                           ' Gone without its quit message, the same.
+                           Simulator.Execute("crash")
+                           PumpUntil(Function() Not IsOnline(M))
+                           CallPrivate(M, "TimerBackgrond_Tick", M, EventArgs.Empty)
+                           PumpUntil(Function() IsOnline(M))
+                           Assert.StartsWith("Connected to FSX" & vbCrLf & "Disconnected from FSX" & vbCrLf & "Connected", M.txtMessages.Text)
                        End Sub)
     End Sub
 
