@@ -73,12 +73,12 @@ Module FPdata
         postData = Text.Encoding.ASCII.GetBytes("acc=" & WS.Account)
         ' ContentLength must be set before the request stream is opened.
         Q.ContentLength = postData.Length
-        ' Send data
-        sendData = Q.GetRequestStream()
-        sendData.Write(postData, 0, postData.Length)
-        ' The request body must be closed before GetResponse is called.
-        sendData.Close()
         Try
+            ' Send data
+            sendData = Q.GetRequestStream()
+            sendData.Write(postData, 0, postData.Length)
+            ' The request body must be closed before GetResponse is called.
+            sendData.Close()
             req = Q.GetResponse
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -105,11 +105,11 @@ Module FPdata
         WS = New WebBridge
         postData = Text.Encoding.ASCII.GetBytes("acc=" & WS.Account)
         Q.ContentLength = postData.Length
-        ' Send data
-        sendData = Q.GetRequestStream()
-        sendData.Write(postData, 0, postData.Length)
-        sendData.Close()
         Try
+            ' Send data
+            sendData = Q.GetRequestStream()
+            sendData.Write(postData, 0, postData.Length)
+            sendData.Close()
             req = Q.GetResponse
         Catch ex As Exception
             MsgBox(ex.Message)

@@ -53,6 +53,19 @@ Public Class ProgramTests
             Assert.Empty(Application.OpenForms.OfType(Of Main)())
             Assert.True(Login.Visible)
         End Using
+
+        ' The weather server gone before the station table is asked for: the error is shown and no
+        ' station is loaded.
+        Dim Proxy = Net.WebRequest.DefaultWebProxy
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:1")
+        Try
+            Using M As New Main
+                Assert.Single(MessageBoxes(DialogResult.OK, Sub() M.LoadWeatherStations(New Form)))
+                Assert.Empty(Stations(M))
+            End Using
+        Finally
+            Net.WebRequest.DefaultWebProxy = Proxy
+        End Try
     End Sub
 
     <Fact>
