@@ -813,7 +813,12 @@ Partial Friend Class Main
         If FSXStatus = FSXStatuses.Online Then
             ' FSX is connected
             _TimerLoadingWeather = True
-            CheckNewMetars()
+            ' A failed fetch leaves the old reports in use.
+            Try
+                CheckNewMetars()
+            Catch ex As Exception
+                LogMessage(ex.Message)
+            End Try
 
             fsx_simconnect.RequestDataOnSimObjectType(DataRequests.LoadNewWeatherStations, _
                                      StructDefinitions.Plane, 0, SIMCONNECT_SIMOBJECT_TYPE.USER)
@@ -940,7 +945,11 @@ Partial Friend Class Main
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         _TimerLoadingWeather = True
-        CheckNewMetars()
+        Try
+            CheckNewMetars()
+        Catch ex As Exception
+            LogMessage(ex.Message)
+        End Try
 
             fsx_simconnect.RequestDataOnSimObjectType(DataRequests.LoadNewWeatherStations, _
                                      StructDefinitions.Plane, 0, SIMCONNECT_SIMOBJECT_TYPE.USER)

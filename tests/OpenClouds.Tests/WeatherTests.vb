@@ -64,6 +64,12 @@ Public Class WeatherTests
                            Assert.Contains("Observation in 0 s: S509 ", Output)
                            Assert.DoesNotContain("S500", Output)
                            Assert.False(Stations(M)("S000").NearUser)
+
+                           ' A failed fetch is shown, and the stations are still chosen again for the position.
+                           Unserve(Feed)
+                           Dim Grid = M.DGAirports.DataSource
+                           SentAfter(M, Sub() Assert.Single(MessageBoxes(DialogResult.OK, Sub() CallPrivate(M, "timerWeatherUpdate_Tick", M, EventArgs.Empty))))
+                           Assert.NotSame(Grid, M.DGAirports.DataSource)
                        End Sub)
     End Sub
 
