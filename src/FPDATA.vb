@@ -225,7 +225,8 @@ Module FPdata
         End Try
         Stream = req.GetResponseStream
         S = New IO.StreamReader(Stream)
-        Return S.ReadToEnd
+        GetMyIP = S.ReadToEnd
+        S.Close()
     End Function
 
 End Module

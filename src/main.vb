@@ -286,7 +286,7 @@ Partial Friend Class Main
     Private Sub closeConnection()
         Try
             If Not fsx_simconnect Is Nothing Then
-
+                fsx_simconnect.Dispose()
                 fsx_simconnect = Nothing
                 DisplayText("Connection closed")
             End If
