@@ -29,7 +29,7 @@ Partial Friend Class Main
         Me.ToolStripFSXStatus = New System.Windows.Forms.ToolStripStatusLabel
         Me.txtMessages = New System.Windows.Forms.TextBox
         Me.Label1 = New System.Windows.Forms.Label
-        Me.TimerBackgrond = New System.Windows.Forms.Timer(Me.components)
+        Me.TimerBackground = New System.Windows.Forms.Timer(Me.components)
         Me.LinkLabel1 = New System.Windows.Forms.LinkLabel
         Me.LabVersion = New System.Windows.Forms.Label
         Me.TabControl1 = New System.Windows.Forms.TabControl
@@ -45,14 +45,14 @@ Partial Friend Class Main
         Me.TabWelvavel = New System.Windows.Forms.TabPage
         Me.txtFormatMetar = New System.Windows.Forms.TextBox
         Me.Button3 = New System.Windows.Forms.Button
-        Me.TXTdELAY = New System.Windows.Forms.TextBox
+        Me.txtDelay = New System.Windows.Forms.TextBox
         Me.Button1 = New System.Windows.Forms.Button
         Me.btnNearestWeatherObservation = New System.Windows.Forms.Button
         Me.DGAirports = New System.Windows.Forms.DataGridView
         Me.txtMETAR = New System.Windows.Forms.TextBox
         Me.btnWeather = New System.Windows.Forms.Button
         Me.timerWeatherUpdate = New System.Windows.Forms.Timer(Me.components)
-        Me.timerBackgroudMetar = New System.Windows.Forms.Timer(Me.components)
+        Me.timerBackgroundMetar = New System.Windows.Forms.Timer(Me.components)
         Me.labelHelp = New System.Windows.Forms.Label
         Me.StatusStrip.SuspendLayout()
         Me.TabControl1.SuspendLayout()
@@ -102,10 +102,10 @@ Partial Friend Class Main
         Me.Label1.TabIndex = 5
         Me.Label1.Text = "Messages"
         '
-        'TimerBackgrond
+        'TimerBackground
         '
-        Me.TimerBackgrond.Enabled = True
-        Me.TimerBackgrond.Interval = 2000
+        Me.TimerBackground.Enabled = True
+        Me.TimerBackground.Interval = 2000
         '
         'LinkLabel1
         '
@@ -230,7 +230,7 @@ Partial Friend Class Main
         '
         Me.TabWelvavel.Controls.Add(Me.txtFormatMetar)
         Me.TabWelvavel.Controls.Add(Me.Button3)
-        Me.TabWelvavel.Controls.Add(Me.TXTdELAY)
+        Me.TabWelvavel.Controls.Add(Me.txtDelay)
         Me.TabWelvavel.Controls.Add(Me.Button1)
         Me.TabWelvavel.Controls.Add(Me.btnNearestWeatherObservation)
         Me.TabWelvavel.Controls.Add(Me.DGAirports)
@@ -260,13 +260,13 @@ Partial Friend Class Main
         Me.Button3.Text = "Test"
         Me.Button3.UseVisualStyleBackColor = True
         '
-        'TXTdELAY
+        'txtDelay
         '
-        Me.TXTdELAY.Location = New System.Drawing.Point(13, 12)
-        Me.TXTdELAY.Name = "TXTdELAY"
-        Me.TXTdELAY.Size = New System.Drawing.Size(51, 20)
-        Me.TXTdELAY.TabIndex = 40
-        Me.TXTdELAY.Text = "0"
+        Me.txtDelay.Location = New System.Drawing.Point(13, 12)
+        Me.txtDelay.Name = "txtDelay"
+        Me.txtDelay.Size = New System.Drawing.Size(51, 20)
+        Me.txtDelay.TabIndex = 40
+        Me.txtDelay.Text = "0"
         '
         'Button1
         '
@@ -315,9 +315,9 @@ Partial Friend Class Main
         '
         Me.timerWeatherUpdate.Interval = 300000
         '
-        'timerBackgroudMetar
+        'timerBackgroundMetar
         '
-        Me.timerBackgroudMetar.Interval = 50
+        Me.timerBackgroundMetar.Interval = 50
         '
         'labelHelp
         '
@@ -370,7 +370,7 @@ Partial Friend Class Main
     Friend WithEvents ToolStripFSXStatus As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents txtMessages As System.Windows.Forms.TextBox
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents TimerBackgrond As System.Windows.Forms.Timer
+    Friend WithEvents TimerBackground As System.Windows.Forms.Timer
     Friend WithEvents LinkLabel1 As System.Windows.Forms.LinkLabel
     Friend WithEvents LabVersion As System.Windows.Forms.Label
     Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
@@ -390,8 +390,8 @@ Partial Friend Class Main
     Friend WithEvents Panel2 As System.Windows.Forms.Panel
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents Button1 As System.Windows.Forms.Button
-    Friend WithEvents TXTdELAY As System.Windows.Forms.TextBox
-    Friend WithEvents timerBackgroudMetar As System.Windows.Forms.Timer
+    Friend WithEvents txtDelay As System.Windows.Forms.TextBox
+    Friend WithEvents timerBackgroundMetar As System.Windows.Forms.Timer
     Friend WithEvents labelHelp As System.Windows.Forms.Label
     Friend WithEvents Button3 As System.Windows.Forms.Button
     Friend WithEvents txtFormatMetar As System.Windows.Forms.TextBox

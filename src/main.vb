@@ -277,7 +277,7 @@ Partial Friend Class Main
         End Select
     End Sub
 
-    Private Sub Manin_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub Main_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
         closeConnection()
         LoginForm.Dispose()
     End Sub
@@ -342,7 +342,7 @@ Partial Friend Class Main
     End Sub
 
 
-    Private Sub TimerBackgrond_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerBackgrond.Tick
+    Private Sub TimerBackground_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerBackground.Tick
         ' While offline, this retries the connection every tick (2000 ms). OnRecvOpen is what
         ' marks the app online.
         If FSXStatus = FSXStatuses.OffLine Then
@@ -413,7 +413,7 @@ Partial Friend Class Main
 
         _WeatherStations(icao).Metar = Metar
 
-        fsx_simconnect.WeatherSetObservation(CInt(TXTdELAY.Text), _WeatherStations(icao).GenerateMetar())
+        fsx_simconnect.WeatherSetObservation(CInt(txtDelay.Text), _WeatherStations(icao).GenerateMetar())
 
 
     End Sub
@@ -429,7 +429,7 @@ Partial Friend Class Main
         Dim Delay As Integer
         Try
             ' The text converts implicitly, and anything non-numeric falls back to a delay of 0.
-            Delay = TXTdELAY.Text
+            Delay = txtDelay.Text
         Catch ex As Exception
             Delay = 0
             MsgBox("DELAY set to 0")
@@ -586,7 +586,7 @@ Partial Friend Class Main
         Dim count As Integer = 0
         ' The timer is stopped and the queue cleared first, so old entries are never mixed with
         ' the new selection.
-        timerBackgroudMetar.Enabled = False
+        timerBackgroundMetar.Enabled = False
         _BackgroundMetars.Clear()
         For Each W In _WeatherStations.Values
             If W.NearUser = True Then
@@ -605,7 +605,7 @@ Partial Friend Class Main
             End If
         Next
         If _TimerLoadingWeather Then
-            timerBackgroudMetar.Enabled = True
+            timerBackgroundMetar.Enabled = True
         End If
 
     End Sub
@@ -759,7 +759,7 @@ Partial Friend Class Main
         End If
         Try
 
-            timerBackgroudMetar.Enabled = False
+            timerBackgroundMetar.Enabled = False
             timerWeatherUpdate.Enabled = False
             fsx_simconnect.Text(SIMCONNECT_TEXT_TYPE.PRINT_MAGENTA, 2, FSXEvents.TextMessage, "Open Clouds Stopped")
             ' The simulator takes its real world weather again, updated every 15 minutes.
@@ -855,13 +855,13 @@ Partial Friend Class Main
                 ' The background timer sends one station per tick, and up to 501 are queued. On
                 ' the first load after Start, 50 ms per tick takes about 25 s. After that, 500 ms
                 ' per tick takes about 250 s, still inside the 300000 ms update period.
-                timerBackgroudMetar.Interval = 50
+                timerBackgroundMetar.Interval = 50
                 _StartingWeather = False
             Else
-                timerBackgroudMetar.Interval = 500
+                timerBackgroundMetar.Interval = 500
             End If
 
-            timerBackgroudMetar.Enabled = True
+            timerBackgroundMetar.Enabled = True
 
     End Sub
 
@@ -871,7 +871,7 @@ Partial Friend Class Main
     ''' </summary>
     Public Sub SelectMetarsToSend()
         ' The background metar sender is doing its thing so stop it with all the old stuff before starting again
-        timerBackgroudMetar.Enabled = False
+        timerBackgroundMetar.Enabled = False
 
         ' Clear the queue for new data
         _BackgroundMetars.Clear()
@@ -956,7 +956,7 @@ Partial Friend Class Main
 
     End Sub
 
-    Private Sub timerBackgroudMetar_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerBackgroudMetar.Tick
+    Private Sub timerBackgroundMetar_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerBackgroundMetar.Tick
 
         If Not FSXStatus = FSXStatuses.Online Then Exit Sub
 
@@ -969,7 +969,7 @@ Partial Friend Class Main
             ' timer off, so the timer only runs while work is queued.
             Do
                 If _BackgroundMetars.Count = 0 Then
-                    timerBackgroudMetar.Enabled = False
+                    timerBackgroundMetar.Enabled = False
                     Exit Sub
                 End If
                 ICAO = _BackgroundMetars.Dequeue

@@ -136,7 +136,7 @@ Friend Module Helpers
             M.LoadWeatherStations(New Form)
             M.Show()
             NoWeatherOptions()
-            CallPrivate(M, "TimerBackgrond_Tick", M, EventArgs.Empty)
+            CallPrivate(M, "TimerBackground_Tick", M, EventArgs.Empty)
             PumpUntil(Function() IsOnline(M))
             Test(M)
         Finally
@@ -153,9 +153,9 @@ Friend Module Helpers
     Friend Function SentAfter(ByVal M As Main, ByVal Action As Action) As String
         Return Printed(Sub()
                            Action()
-                           PumpUntil(Function() M.timerBackgroudMetar.Enabled)
-                           While M.timerBackgroudMetar.Enabled
-                               CallPrivate(M, "timerBackgroudMetar_Tick", M, EventArgs.Empty)
+                           PumpUntil(Function() M.timerBackgroundMetar.Enabled)
+                           While M.timerBackgroundMetar.Enabled
+                               CallPrivate(M, "timerBackgroundMetar_Tick", M, EventArgs.Empty)
                            End While
                        End Sub)
     End Function

@@ -73,7 +73,7 @@ Public Class ProgramTests
         Serve(StationTable, Table(London))
         WithOnlineMain(Sub(M)
                            Assert.Equal("Off Line", M.ToolStripFSXStatus.Text)
-                           CallPrivate(M, "TimerBackgrond_Tick", M, EventArgs.Empty)
+                           CallPrivate(M, "TimerBackground_Tick", M, EventArgs.Empty)
                            Assert.Equal("On Line", M.ToolStripFSXStatus.Text)
                            Assert.Equal(Drawing.Color.Green, M.ToolStripFSXStatus.ForeColor)
                            Assert.StartsWith("Connected to FSX", M.txtMessages.Text)
@@ -119,7 +119,7 @@ Public Class ProgramTests
                            Simulator.Execute("move 51.15 -0.19 500")
                            Simulator.Execute("exception 1")
                            PumpUntil(Function() M.txtMessages.Text.StartsWith("Exception"))
-                           Assert.False(M.timerBackgroudMetar.Enabled)
+                           Assert.False(M.timerBackgroundMetar.Enabled)
                        End Sub)
     End Sub
 
@@ -134,14 +134,14 @@ Public Class ProgramTests
                            Simulator.Execute("quit")
                            PumpUntil(Function() Not IsOnline(M))
                            Assert.StartsWith("Disconnected from FSX", M.txtMessages.Text)
-                           CallPrivate(M, "TimerBackgrond_Tick", M, EventArgs.Empty)
+                           CallPrivate(M, "TimerBackground_Tick", M, EventArgs.Empty)
                            PumpUntil(Function() IsOnline(M))
                            Assert.StartsWith("Connected to FSX" & vbCrLf & "Disconnected from FSX", M.txtMessages.Text)
 
                            ' Gone without its quit message, the same.
                            Simulator.Execute("crash")
                            PumpUntil(Function() Not IsOnline(M))
-                           CallPrivate(M, "TimerBackgrond_Tick", M, EventArgs.Empty)
+                           CallPrivate(M, "TimerBackground_Tick", M, EventArgs.Empty)
                            PumpUntil(Function() IsOnline(M))
                            Assert.StartsWith("Connected to FSX" & vbCrLf & "Disconnected from FSX" & vbCrLf & "Connected", M.txtMessages.Text)
                        End Sub)
@@ -198,7 +198,7 @@ Public Class ProgramTests
     Public Sub Job12_TheHiddenTestPageSendsReportsAndShowsTheNearestObservation()
         Serve(StationTable, Table(London))
         WithOnlineMain(Sub(M)
-                           M.TXTdELAY.Text = "30"
+                           M.txtDelay.Text = "30"
                            M.txtMETAR.Text = "EGLL 151150Z 24012KT 9999 FEW030 12/08 Q1012"
                            M.txtFormatMetar.Text = "EGLL 24010KT 0800 FG 05/05 Q1020"
                            Dim Output = Printed(Sub()
