@@ -4,7 +4,7 @@ Module FPdata
     ''' Percent-encodes ampersands so they are not read as form field separators. The caller's
     ''' string is changed in place.
     ''' </summary>
-    Private Sub EscapeSQL(ByRef sql As String)
+    Private Sub EscapeAmpersands(ByRef sql As String)
         sql = sql.Replace("&", "%26")
     End Sub
     ''' <summary>

@@ -1,6 +1,6 @@
 Module Globals
     Public Const REGISTRYROOT As String = "HKEY_CURRENT_USER\SOFTWARE\CalsaVia\OpenClouds"
-    Friend OCversion As Double = 1.05, OCminorversion As Integer = 0, g_MyIPAdress As Long
+    Friend OCversion As Double = 1.05, OCminorversion As Integer = 0, g_MyIPAddress As Long
     Friend WeatherCoverFog As Boolean = False, WeatherHighClouds As Boolean = False, WeatherLimitVisibility As Boolean = False
     Friend rand As Random
 
@@ -14,14 +14,14 @@ Module Globals
     ''' <summary>
     ''' There are 3280.84 feet per kilometre, so 10000 ft gives about 3.048 km.
     ''' </summary>
-    Public Function ConverFeetToKm(ByVal Feet As Integer) As Double
+    Public Function ConvertFeetToKm(ByVal Feet As Integer) As Double
         Return (Feet / 3280.839895013123)
     End Function
 
     ''' <summary>
     ''' Example: 1000 ft gives 304.8 m.
     ''' </summary>
-    Public Function ConverFeetToMeters(ByVal Feet As Integer) As Double
+    Public Function ConvertFeetToMeters(ByVal Feet As Integer) As Double
         Return (Feet / 3.280839895013123)
     End Function
 

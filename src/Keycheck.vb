@@ -6,7 +6,7 @@ Module Keycheck
     ''' <summary>
     ''' The control receives the uppercased character. Other modes leave the key unchanged.
     ''' </summary>
-    Public Sub KeypRESS(ByVal Mode As KeyModes, ByRef e As System.Windows.Forms.KeyPressEventArgs)
+    Public Sub KeyPress(ByVal Mode As KeyModes, ByRef e As System.Windows.Forms.KeyPressEventArgs)
         If Mode = KeyModes.Characters Then
             e.KeyChar = UCase(e.KeyChar)
         End If

@@ -23,7 +23,7 @@ Friend Class WeatherStation
     Public NearUser As Boolean = False
     Public MetarStatus As MetarStatuses = MetarStatuses.Empty
     ' The parts of the report, each "" where the report lacks it. Visibility is in metres, or CAVOK.
-    Public Time As String = "", MetarSurfacedWind As String = "", Visibility As String = ""
+    Public Time As String = "", MetarSurfaceWind As String = "", Visibility As String = ""
     Public Weather As String = "", Clouds As String = "", Temp As String = "", Pressure As String = ""
     ''' <summary>
     ''' The aircraft's position, set by Weatherstations.SetNearUser.
@@ -53,15 +53,15 @@ Friend Class WeatherStation
         End Get
         Set(ByVal value As String)
             _Metar = Trim(value)
-            Time = "" : MetarSurfacedWind = "" : Visibility = "" : Weather = "" : Clouds = "" : Temp = "" : Pressure = ""
+            Time = "" : MetarSurfaceWind = "" : Visibility = "" : Weather = "" : Clouds = "" : Temp = "" : Pressure = ""
             For Each Group In _Metar.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                 If Group = "BECMG" OrElse Group = "NOSIG" Then Exit For
                 If Regex.IsMatch(Group, "^\d{4,6}Z$") Then
                     Time = Group
                 ElseIf Regex.IsMatch(Group, "^(\d{3}|VRB)\d{2,3}(G\d{2,3})?(KT|MPS|KMH)$") Then
-                    MetarSurfacedWind = Group
-                ElseIf Regex.IsMatch(Group, "^\d{3}V\d{3}$") AndAlso MetarSurfacedWind <> "" Then
-                    MetarSurfacedWind &= " " & Group
+                    MetarSurfaceWind = Group
+                ElseIf Regex.IsMatch(Group, "^\d{3}V\d{3}$") AndAlso MetarSurfaceWind <> "" Then
+                    MetarSurfaceWind &= " " & Group
                 ElseIf Group = "CAVOK" OrElse Regex.IsMatch(Group, "^\d{4}M?$") Then
                     Visibility = Group.TrimEnd("M"c)
                 ElseIf Regex.IsMatch(Group, "^P?\d{1,2}SM$") Then
@@ -78,7 +78,7 @@ Friend Class WeatherStation
             Next
             If _Metar = "" Then
                 MetarStatus = MetarStatuses.Empty
-            ElseIf MetarSurfacedWind & Visibility & Weather & Clouds & Temp & Pressure = "" Then
+            ElseIf MetarSurfaceWind & Visibility & Weather & Clouds & Temp & Pressure = "" Then
                 MetarStatus = MetarStatuses.failed
             Else
                 MetarStatus = MetarStatuses.Verified
@@ -99,7 +99,7 @@ Friend Class WeatherStation
     ''' </summary>
     Public Function GenerateMetar() As String
         Dim Report As String = ICAO
-        For Each Group In New String() {Time, MetarSurfacedWind, Visibility, VisibilityLayers(), Weather, Clouds, _
+        For Each Group In New String() {Time, MetarSurfaceWind, Visibility, VisibilityLayers(), Weather, Clouds, _
                                         FogCover(), HighClouds(), Temp, Pressure}
             If Group <> "" Then Report &= " " & Group
         Next
@@ -139,7 +139,7 @@ Friend Class WeatherStation
         Dim Layers As New List(Of String)
         For Base As Integer = 1500 To 40000 Step 1500
             Dim Miles As Double = 24 + (Base - 1500) * (110 - 24) / (40000 - 1500)
-            Layers.Add(CInt(Miles * MetresPerMile) & "&B" & CInt(ConverFeetToMeters(Base)) & "&D" & CInt(ConverFeetToMeters(1500)))
+            Layers.Add(CInt(Miles * MetresPerMile) & "&B" & CInt(ConvertFeetToMeters(Base)) & "&D" & CInt(ConvertFeetToMeters(1500)))
         Next
         Return String.Join(" ", Layers.ToArray())
     End Function

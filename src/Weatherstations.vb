@@ -17,7 +17,7 @@ Friend Class Weatherstations
     ''' <summary>
     ''' The stations flagged NearUser, as a table for the grid.
     ''' </summary>
-    Public Function ReuturnNearUser() As DataTable
+    Public Function ReturnNearUser() As DataTable
         Dim dt As New DataTable
         dt.Columns.Add("ICAO")
         dt.Columns.Add("Distance", GetType(Double))

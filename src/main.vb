@@ -649,7 +649,7 @@ Partial Friend Class Main
         Dim TempMissing As Boolean = False
         Dim MissingWindsAloft As Boolean = False
 
-        If BrokenWS.MetarSurfacedWind = "" Then
+        If BrokenWS.MetarSurfaceWind = "" Then
             WindMissing = True
         End If
         If BrokenWS.Pressure = "" Then
@@ -689,9 +689,9 @@ Partial Friend Class Main
 
             W = _WeatherStations(fieldData("ICAO"))
             If WindMissing Then
-                If W.MetarSurfacedWind <> "" Then
+                If W.MetarSurfaceWind <> "" Then
 
-                    BrokenWS.MetarSurfacedWind = W.MetarSurfacedWind
+                    BrokenWS.MetarSurfaceWind = W.MetarSurfaceWind
                     WindMissing = False
                 End If
             End If
@@ -848,7 +848,7 @@ Partial Friend Class Main
         SelectMetarsToSend()
         SetMissingMetarsNearUser()
 
-        DGAirports.DataSource = _WeatherStations.ReuturnNearUser()
+        DGAirports.DataSource = _WeatherStations.ReturnNearUser()
 
 
             If _StartingWeather Then

@@ -17,7 +17,7 @@ Public Class WeatherStationTests
         Dim W = Station("  151150Z AUTO 27010G20KT 240V300 2400 -RA BR BKN008 OVC020 M02/M05 A2992 NOSIG 9999 ")
         Assert.Equal(WeatherStation.MetarStatuses.Verified, W.MetarStatus)
         Assert.Equal("151150Z AUTO 27010G20KT 240V300 2400 -RA BR BKN008 OVC020 M02/M05 A2992 NOSIG 9999", W.Metar)
-        Assert.Equal("27010G20KT 240V300", W.MetarSurfacedWind)
+        Assert.Equal("27010G20KT 240V300", W.MetarSurfaceWind)
         Assert.Equal("M02/M05", W.Temp)
         Assert.Equal("A2992", W.Pressure)
         Assert.Equal("EGLL 151150Z 27010G20KT 240V300 2400 -RA BR BKN008 OVC020 M02/M05 A2992", W.GenerateMetar())
@@ -80,7 +80,7 @@ Public Class WeatherStationTests
         Stations.SetNearUser(50.4775, -0.4614)
         Assert.Equal(60, Stations("EGLL").DistanceFromUser(), 6)
         Stations("EGLL").NearUser = True
-        Assert.Equal("EGLL", Stations.ReuturnNearUser().Rows(0)("ICAO"))
+        Assert.Equal("EGLL", Stations.ReturnNearUser().Rows(0)("ICAO"))
     End Sub
 
 End Class
