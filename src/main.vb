@@ -328,17 +328,17 @@ Partial Friend Class Main
 
     Private Sub chkCoverFog_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkCoverFog.CheckedChanged
         WeatherCoverFog = chkCoverFog.Checked
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\CalsaVia\OpenClouds", "WeatherCoverFog", WeatherCoverFog)
+        My.Computer.Registry.SetValue(REGISTRYROOT, "WeatherCoverFog", WeatherCoverFog)
     End Sub
 
     Private Sub chkHighClouds_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkHighClouds.CheckedChanged
         WeatherHighClouds = chkHighClouds.Checked
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\CalsaVia\OpenClouds", "WeatherHighClouds", WeatherHighClouds)
+        My.Computer.Registry.SetValue(REGISTRYROOT, "WeatherHighClouds", WeatherHighClouds)
     End Sub
 
     Private Sub chkLimitVisibility_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkLimitVisibility.CheckedChanged
         WeatherLimitVisibility = chkLimitVisibility.Checked
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\CalsaVia\OpenClouds", "WeatherLimitVisibility", WeatherLimitVisibility)
+        My.Computer.Registry.SetValue(REGISTRYROOT, "WeatherLimitVisibility", WeatherLimitVisibility)
     End Sub
 
 
@@ -380,9 +380,9 @@ Partial Friend Class Main
 
             ' A missing value reads as False. Setting Checked to a new value fires CheckedChanged,
             ' which writes the value straight back to the registry.
-            chkCoverFog.Checked = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\CalsaVia\OpenClouds", "WeatherCoverFog", False)
-            chkHighClouds.Checked = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\CalsaVia\OpenClouds", "WeatherHighClouds", False)
-            chkLimitVisibility.Checked = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\CalsaVia\OpenClouds", "WeatherLimitVisibility", False)
+            chkCoverFog.Checked = My.Computer.Registry.GetValue(REGISTRYROOT, "WeatherCoverFog", False)
+            chkHighClouds.Checked = My.Computer.Registry.GetValue(REGISTRYROOT, "WeatherHighClouds", False)
+            chkLimitVisibility.Checked = My.Computer.Registry.GetValue(REGISTRYROOT, "WeatherLimitVisibility", False)
 
         Catch ex As Exception
             MsgBox(ex.Message)
