@@ -63,7 +63,7 @@ Module FPdata
     ''' </summary>
     Public Function GetWebPageSecure(ByVal url As String) As String
         Dim Q As System.Net.WebRequest, req As System.Net.WebResponse, WS As WebBridge
-        Dim postData As Byte(), sendData, outStream, Stream As IO.Stream, S As IO.StreamReader
+        Dim postData As Byte(), sendData, Stream As IO.Stream, S As IO.StreamReader
         Q = System.Net.WebRequest.Create(url)
         With Q
             .Method = "Post"
@@ -96,7 +96,7 @@ Module FPdata
     ''' </summary>
     Public Function GetWebStreamSecure(ByVal url As String) As IO.Stream
         Dim Q As System.Net.WebRequest, req As System.Net.WebResponse, WS As WebBridge
-        Dim postData As Byte(), sendData, outStream As IO.Stream
+        Dim postData As Byte(), sendData As IO.Stream
         Q = System.Net.WebRequest.Create(url)
         With Q
             .Method = "Post"
@@ -139,7 +139,6 @@ Module FPdata
     ''' </summary>
     Public Function GetWebStream(ByVal url As String) As IO.Stream
         Dim Q As System.Net.WebRequest, req As System.Net.WebResponse
-        Dim Stream As System.IO.Stream, S As System.IO.StreamReader
         Q = System.Net.WebRequest.Create(url)
         With Q
             .Method = "GET"
@@ -211,7 +210,7 @@ Module FPdata
     ''' </summary>
     Public Function GetMyIP() As String
         Dim Q As System.Net.WebRequest, req As System.Net.WebResponse
-        Dim Stream As System.IO.Stream, S As System.IO.StreamReader, Row As String
+        Dim Stream As System.IO.Stream, S As System.IO.StreamReader
         Q = System.Net.WebRequest.Create("http://downloads.example/db/vb/myip.php")
         With Q
             .Method = "GET"

@@ -517,7 +517,6 @@ Partial Friend Class Main
         While Not srReader.EndOfStream
             line = srReader.ReadLine()
             If line <> "" Then
-                Dim i As Integer = 0
                 ' Each line is a four-character station code, one separator character, then the
                 ' report.
                 icao = line.Substring(0, 4)
