@@ -2,14 +2,14 @@ Imports Microsoft.FlightSimulator.SimConnect
 Imports Microsoft.Win32
 
 ''' <summary>
-''' The jobs of the login and main windows, through the program's own forms and the stand-ins.
+''' What the login and main windows do, through the program's own forms and the stand-ins.
 ''' </summary>
 Public Class ProgramTests
     Private Const London As String = "EGLL~51.4775~-0.4614~83~151200~3000:24015"
     Private Const Gatwick As String = "EGKK~51.1481~-0.1903~202~151100~"
 
     <Fact>
-    Public Sub Job1_StartShowsTheLoginWindowWithItsVersion()
+    Public Sub StartShowsTheLoginWindowWithItsVersion()
         Using Login As New LoginForm
             Login.Show()
             Assert.Equal("Open Clouds", Login.Text)
@@ -19,7 +19,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job2_ConnectLoadsTheStationsOpensMainAndHidesTheLogin()
+    Public Sub ConnectLoadsTheStationsOpensMainAndHidesTheLogin()
         Serve(VersionFile, "1.05" & vbLf & "1.05" & vbLf)
         Serve(StationTable, Table(London, Gatwick))
         Using Login As New LoginForm
@@ -40,7 +40,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job2_OutOfDateOrNoServerStopsBeforeTheMainWindow()
+    Public Sub OutOfDateOrNoServerStopsBeforeTheMainWindow()
         Using Login As New LoginForm
             Login.Show()
             Serve(VersionFile, "1.06" & vbLf & "1.06" & vbLf)
@@ -69,7 +69,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job3_TheBackgroundTimerConnectsAndShowsTheStatus()
+    Public Sub TheBackgroundTimerConnectsAndShowsTheStatus()
         Serve(StationTable, Table(London))
         WithOnlineMain(Sub(M)
                            Assert.Equal("Off Line", M.ToolStripFSXStatus.Text)
@@ -82,7 +82,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job4_AnOptionIsSavedAndReadBackAtTheNextStart()
+    Public Sub AnOptionIsSavedAndReadBackAtTheNextStart()
         Using M As New Main
             M.Show()
             M.chkHighClouds.Checked = True
@@ -101,7 +101,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job7_StopClouds()
+    Public Sub StopCloudsGivesTheSimulatorItsRealWorldWeatherBack()
         Serve(StationTable, Table(London))
         Using M As New Main
             M.Show()
@@ -124,7 +124,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job8_QuitDisconnectsUntilTheNextTickAndExceptionsAreLogged()
+    Public Sub QuitDisconnectsUntilTheNextTickAndExceptionsAreLogged()
         Serve(StationTable, Table(London))
         WithOnlineMain(Sub(M)
                            Simulator.Execute("exception 1")
@@ -148,7 +148,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job9_ClosingWhileInOpenCloudsModeAsksFirst()
+    Public Sub ClosingWhileInOpenCloudsModeAsksFirst()
         Serve(StationTable, Table(London))
         WithOnlineMain(Sub(M)
                            M._WeatherMode = Main.WeatherModes.CalsaVia
@@ -165,7 +165,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job10_HelpCoversMessagesWhileHoveringAndDoubleClickClears()
+    Public Sub HelpCoversMessagesWhileHoveringAndDoubleClickClears()
         Using M As New Main
             M.Show()
             CallPrivate(M.chkLimitVisibility, "OnMouseEnter", EventArgs.Empty)
@@ -185,7 +185,7 @@ Public Class ProgramTests
     ''' This machine has no desktop browser, so Mono answers that it cannot find the address.
     ''' </summary>
     <Fact>
-    Public Sub Job11_TheLinkIsHandedToTheDesktopsBrowser()
+    Public Sub TheLinkIsHandedToTheDesktopsBrowser()
         Using M As New Main
             M.Show()
             Dim Handed = Assert.Throws(Of Reflection.TargetInvocationException)(Sub() CallPrivate(M.LinkLabel1, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(M.LinkLabel1.Links(0))))
@@ -195,7 +195,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job12_TheHiddenTestPageSendsReportsAndShowsTheNearestObservation()
+    Public Sub TheHiddenTestPageSendsReportsAndShowsTheNearestObservation()
         Serve(StationTable, Table(London))
         WithOnlineMain(Sub(M)
                            M.txtDelay.Text = "30"

@@ -16,7 +16,7 @@ Public Class WeatherTests
         "EGKK 151150Z 23010KT 1 1/2SM BR BKN008 10/09 TEMPO 0800 FG", "EGLC 151150Z 25014G25KT 3/4SM -RA OVC005 11/10 Q1013 RMK RAIN")
 
     <Fact>
-    Public Sub Job5_StartSendsAReportForEachNearStation()
+    Public Sub StartSendsAReportForEachNearStation()
         Serve(StationTable, LondonTable)
         Serve(Feed, LondonFeed)
         WithOnlineMain(Sub(M)
@@ -40,7 +40,7 @@ Public Class WeatherTests
     End Sub
 
     <Fact>
-    Public Sub Job6_UpdatesResendChangedReportsAndStationsNearTheNewPosition()
+    Public Sub UpdatesResendChangedReportsAndStationsNearTheNewPosition()
         ' 510 stations a tenth of a degree apart northwards from the equator, so 501 are near either end.
         Dim Records As New List(Of String), Lines As New List(Of String)
         For N = 0 To 509
