@@ -4,8 +4,8 @@ Module FPdata
     ''' Percent-encodes ampersands so they are not read as form field separators. The caller's
     ''' string is changed in place.
     ''' </summary>
-    Private Sub EscapeAmpersands(ByRef sql As String)
-        sql = sql.Replace("&", "%26")
+    Private Sub EscapeAmpersands(ByRef text As String)
+        text = text.Replace("&", "%26")
     End Sub
     ''' <summary>
     ''' Builds a table from the text "^" records of "~" fields. The first record holds the column
